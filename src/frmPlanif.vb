@@ -473,6 +473,162 @@ Public Class frmPlanif
         End Try
     End Function
 
+#Region "Chargement du formulaire et évènements"
+
+    ''' <summary>
+    ''' Opens the scheduler from its menu entry (named apart from the loadForm flag): loads frmPlanif.srf once, lays it out, fills the tree and
+    ''' the execution mode lists, then shows it. A second call brings the open form forward.
+    ''' </summary>
+    Public Shared Sub OpenForm()
+        Try
+            SBOforms.Item(FrmUID).Select()
+            Exit Sub
+        Catch ex As Exception
+            'Formulaire non ouvert
+        End Try
+
+        SBO_Application.LoadBatchActions(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "frmPlanif.srf")))
+        Dim oForm As SAPbouiCOM.Form = SBOforms.Item(FrmUID)
+        resizable = True
+        FormResize(FrmUID)
+        LoadTreeView(oForm)
+        InitRbExecMode(FrmUID, 1, False)
+        oForm.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Fills gTreeView from the params database, one row per planif (type 1), per file and export
+    ''' (type 2) and per task with neither (type 0), then fills the search lists.
+    ''' </summary>
+    Private Shared Sub LoadTreeView(ByVal pForm As SAPbouiCOM.Form)
+        Dim SQL As String = "SELECT t.""Name"", '1', p.""Name"", '', p.""Code"", '' FROM ""CRTasks"" t JOIN ""CRPlanifs"" p ON p.""Task"" = t.""Code"" " &
+                            "UNION ALL SELECT t.""Name"", '2', f.""Name"", COALESCE(e.""Name"", ''), '', COALESCE(e.""Code"", '') FROM ""CRTasks"" t JOIN ""CRFiles"" f ON f.""Task"" = t.""Code"" LEFT JOIN ""CRExports"" e ON e.""File"" = f.""Code"" " &
+                            "UNION ALL SELECT t.""Name"", '0', '', '', '', '' FROM ""CRTasks"" t WHERE NOT EXISTS (SELECT 1 FROM ""CRPlanifs"" p WHERE p.""Task"" = t.""Code"") AND NOT EXISTS (SELECT 1 FROM ""CRFiles"" f WHERE f.""Task"" = t.""Code"") " &
+                            "ORDER BY 1, 2, 3, 4"
+        Dim rs As ADODB.Recordset = OpenRecordset(SQL)
+
+        gTreeView = CType(pForm.Items.Item("gTreeView").Specific, SAPbouiCOM.Grid)
+        With gTreeView.DataTable
+            Do While Not rs.EOF
+                .Rows.Add()
+                For j As Integer = 0 To .Columns.Count - 1
+                    .SetValue(j, .Rows.Count - 1, rs.Fields.Item(j).Value.ToString())
+                Next
+                rs.MoveNext()
+            Loop
+        End With
+        CollapseEmptyRows(gTreeView)
+
+        FillSearchList(pForm.Items.Item("bSrcTask").Specific, "SELECT ""Code"", ""Name"" FROM ""CRTasks"" ORDER BY ""Name""")
+        FillSearchList(pForm.Items.Item("bSrcFile").Specific, "SELECT ""Code"", ""Name"" FROM ""CRFiles"" ORDER BY ""Name""")
+        FillSearchList(pForm.Items.Item("bSrcExp").Specific, "SELECT ""Code"", ""Name"" FROM ""CRExports"" ORDER BY ""Name""")
+    End Sub
+
+    Private Shared Sub FillSearchList(ByVal pCombo As Object, ByVal pSQL As String)
+        Dim rs As ADODB.Recordset = OpenRecordset(pSQL)
+        Do While Not rs.EOF
+            pCombo.ValidValues.Add(rs.Fields.Item("Code").Value.ToString(), rs.Fields.Item("Name").Value.ToString())
+            rs.MoveNext()
+        Loop
+    End Sub
+
+    Private Shared Function OpenRecordset(ByVal pSQL As String) As ADODB.Recordset
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams
+        cmd.CommandText = pSQL
+        Return cmd.Execute()
+    End Function
+
+    ''' <summary>
+    ''' A click on a tree row: a level-1 group row is a task, a level-3 group row a planif or a file
+    ''' (the type of the first leaf below), a leaf with an ECode an export.
+    ''' </summary>
+    Private Shared Sub TreeViewClick(ByVal pFormUID As String, ByVal pRow As Integer)
+        Dim iLevel As Integer = 0
+        Dim iParent As Integer = pRow
+        Do While iParent <> -1
+            iParent = gTreeView.Rows.GetParent(iParent)
+            iLevel += 1
+        Loop
+
+        If gTreeView.Rows.IsLeaf(pRow) Then
+            If gTreeView.DataTable.GetValue("ECode", gTreeView.GetDataTableRowIndex(pRow)) <> "" Then BlockVisible(pFormUID, eTypeInPlanif.Export)
+        ElseIf iLevel = 1 Then
+            BlockVisible(pFormUID, eTypeInPlanif.Task)
+        ElseIf iLevel = 3 Then
+            BlockVisible(pFormUID, CInt(gTreeView.DataTable.GetValue(1, gTreeView.GetDataTableRowIndex(pRow + 1))))
+        End If
+    End Sub
+
+    ''' <summary>The scheduler's item events, routed by frmStart.</summary>
+    Public Shared Sub ItemEvent(ByVal pFormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef pBubbleEvent As Boolean)
+        Dim oForm As SAPbouiCOM.Form = SBOforms.Item(pFormUID)
+
+        If pVal.BeforeAction Then
+            If pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED AndAlso pVal.ItemUID = "bSave" Then
+                Select Case ControlePlanif(oForm)
+                    Case 1
+                        SBO_Application.MessageBox("L'heure saisie est incorrecte.")
+                        pBubbleEvent = False
+                    Case 2
+                        SBO_Application.MessageBox("La séquence est incomplète.")
+                        pBubbleEvent = False
+                End Select
+            End If
+            Exit Sub
+        End If
+
+        Select Case pVal.EventType
+            Case SAPbouiCOM.BoEventTypes.et_FORM_RESIZE
+                FormResize(pFormUID)
+            Case SAPbouiCOM.BoEventTypes.et_CLICK
+                If pVal.ItemUID = "gTreeView" AndAlso pVal.Row >= 0 Then TreeViewClick(pFormUID, pVal.Row)
+            Case SAPbouiCOM.BoEventTypes.et_COMBO_SELECT
+                If pVal.ItemUID = "cbEachMode" Then InitCbEachMode(pFormUID, CInt(CType(oForm.Items.Item("cbEachMode").Specific, SAPbouiCOM.ComboBox).Selected.Value))
+            Case SAPbouiCOM.BoEventTypes.et_DOUBLE_CLICK
+                If pVal.ItemUID = "gSeq" AndAlso pVal.ColUID = "Export" AndAlso pVal.Row >= 0 Then
+                    rowSearch = pVal.Row
+                    Search = New IXVINOR_SBOClass.frmSelect(pFormUID, OpenRecordset("SELECT ""Code"", ""Name"" FROM ""CRExports"" ORDER BY ""Code"""))
+                End If
+            Case SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED
+                Select Case pVal.ItemUID
+                    Case "bNewTask"
+                        BlockVisible(pFormUID, eTypeInPlanif.Task, True)
+                    Case "bPlanifNew"
+                        BlockVisible(pFormUID, eTypeInPlanif.Planif, True)
+                    Case "bFileNew"
+                        BlockVisible(pFormUID, eTypeInPlanif.File, True)
+                    Case "bExportNew"
+                        BlockVisible(pFormUID, eTypeInPlanif.Export, True)
+                    Case "rbInterval"
+                        InitRbExecMode(pFormUID, 1, True)
+                    Case "rbPlanif"
+                        InitRbExecMode(pFormUID, 2, True)
+                    Case "bAddSeq"
+                        CType(oForm.Items.Item("gSeq").Specific, SAPbouiCOM.Grid).DataTable.Rows.Add()
+                    Case "bParFic"
+                        frmParcourirFichier.LoadForm(pFormUID)
+                End Select
+        End Select
+    End Sub
+
+    ''' <summary>The menu events, routed by frmStart: the scheduler's entry, and Find (1281) and Add (1282) on the scheduler.</summary>
+    Public Shared Sub MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef pBubbleEvent As Boolean)
+        If pVal.BeforeAction Then Exit Sub
+
+        Select Case pVal.MenuUID
+            Case FrmUID
+                OpenForm()
+            Case "1281", "1282"
+                Dim oForm As SAPbouiCOM.Form = SBOforms.ActiveForm
+                If oForm Is Nothing OrElse oForm.TypeEx <> FrmUID Then Exit Sub
+                oForm.DataSources.UserDataSources.Item("AddOrSrc").ValueEx = If(pVal.MenuUID = "1281", "FIND", "ADD")
+                EnableSearchOrAddMode(oForm)
+        End Select
+    End Sub
+
+#End Region
+
 #Region "Load and length form datas"
 
     ''' <summary>
