@@ -14,6 +14,70 @@ Partial Public Class frmParcourirFichier
     Private Shared sRootPath As String = ""
 
     ''' <summary>
+    ''' Opens the dialog for the form pFormParentUID, whose tFic field receives the chosen file: loads
+    ''' frmParcourirFichier.srf, takes the report root folder from App.config and fills both grids.
+    ''' </summary>
+    Public Shared Sub LoadForm(ByVal pFormParentUID As String)
+        Dim oForm As SAPbouiCOM.Form
+
+        SBO_Application.LoadBatchActions(System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "frmParcourirFichier.srf")))
+        oForm = SBOforms.Item("frmParcourirFichier")
+        ' Visible first: the grids are filled through the active form.
+        oForm.Visible = True
+        sRootPath = ConfigurationManager.AppSettings("ReportRoot")
+        oForm.DataSources.UserDataSources.Item("FormParent").ValueEx = pFormParentUID
+        CType(oForm.Items.Item("cbFileType").Specific, SAPbouiCOM.ComboBox).Select("rpt", BoSearchKey.psk_ByValue)
+
+        LoadGridFolders(oForm)
+        LoadGridFiles(oForm)
+        resizable = True
+        FormResize(oForm.UniqueID)
+    End Sub
+
+    ''' <summary>
+    ''' Runs after the UI API has handled an item event on this dialog: a click on a folder leaf or a
+    ''' file type change shows the files of the selected folder, and a resize lays the dialog out again.
+    ''' </summary>
+    Public Shared Sub AfterItemEvent(ByVal pFormUID As String, ByRef pEvent As ItemEvent)
+        Select Case pEvent.EventType
+            Case SAPbouiCOM.BoEventTypes.et_CLICK
+                If pEvent.ItemUID = "gDosList" AndAlso CType(SBOforms.Item(pFormUID).Items.Item("gDosList").Specific, SAPbouiCOM.Grid).Rows.IsLeaf(pEvent.Row) Then
+                    LoadFilesInPath(GetSelectedFolder())
+                End If
+            Case SAPbouiCOM.BoEventTypes.et_COMBO_SELECT
+                If pEvent.ItemUID = "cbFileType" Then LoadFilesInPath(GetSelectedFolder())
+            Case SAPbouiCOM.BoEventTypes.et_FORM_RESIZE
+                FormResize(pFormUID)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' The folder of the leaf selected in gDosList below the root, as \A\B, or "" where none is.
+    ''' </summary>
+    Private Shared Function GetSelectedFolder() As String
+        Dim oGrdDos As SAPbouiCOM.Grid = CType(SBOforms.ActiveForm.Items.Item("gDosList").Specific, SAPbouiCOM.Grid)
+        Dim sFolder As String = ""
+
+        If oGrdDos.Rows.SelectedRows.Count = 1 AndAlso oGrdDos.Rows.IsLeaf(oGrdDos.Rows.SelectedRows.Item(0)) Then
+            Dim iRowData As Integer = oGrdDos.GetDataTableRowIndex(oGrdDos.Rows.SelectedRows.Item(0))
+            For i As Integer = 0 To oGrdDos.DataTable.Columns.Count - 1
+                If oGrdDos.DataTable.GetValue(i, iRowData) <> "" Then sFolder = sFolder & "\" & oGrdDos.DataTable.GetValue(i, iRowData)
+            Next i
+        End If
+        Return sFolder
+    End Function
+
+    ''' <summary>
+    ''' The full path of the file selected in gFicList, in the folder selected in gDosList (the root
+    ''' where none is).
+    ''' </summary>
+    Private Shared Function GetPathSelectedFile() As String
+        Dim oGrdFic As SAPbouiCOM.Grid = CType(SBOforms.ActiveForm.Items.Item("gFicList").Specific, SAPbouiCOM.Grid)
+
+        Return sRootPath & GetSelectedFolder() & "\" & oGrdFic.DataTable.GetValue("Fichiers", oGrdFic.GetDataTableRowIndex(oGrdFic.Rows.SelectedRows.Item(0)))
+    End Function
+
+    ''' <summary>
     ''' Runs before the UI API handles an item event on this dialog, and setting pBubbleEvent to
     ''' False cancels the default handling. Items are looked up on the active form, so the dialog
     ''' must be active when events arrive.
@@ -250,7 +314,7 @@ Partial Public Class frmParcourirFichier
                 Next sLibelle
             Else
                 For Each sDir As String In sDirectories
-                    LoadFoldersInRootPath(pSubDirectory & "\" & sDir.Split("\")(sDir.Split("\").Length() - 1))
+                    LoadFoldersInRootPath(pSubDirectory & "\" & sDir.Split("\"c, "/"c)(sDir.Split("\"c, "/"c).Length() - 1))
                 Next sDir
             End If
         Catch exc As Exception
@@ -275,7 +339,7 @@ Partial Public Class frmParcourirFichier
             If iNiv > iNivMax Then iNivMax = iNiv
         Else
             For Each sDir As String In sDirectories
-                GetNiveauMaxDirectories(pSubDirectory & "\" & sDir.Split("\")(sDir.Split("\").Length() - 1), iNivMax, iNiv + 1)
+                GetNiveauMaxDirectories(pSubDirectory & "\" & sDir.Split("\"c, "/"c)(sDir.Split("\"c, "/"c).Length() - 1), iNivMax, iNiv + 1)
             Next sDir
         End If
     End Sub
@@ -301,8 +365,8 @@ Partial Public Class frmParcourirFichier
                 ' a.RPT does not, and a name without a dot is compared whole.
                 If sFile.Split(New Char() {"."c})(sFile.Split(New Char() {"."c}).Length() - 1) = sFileType Then
                     odtFic.Rows.Add()
-                    ' Only the part after the last backslash is stored.
-                    odtFic.SetValue("Fichiers", odtFic.Rows.Count - 1, sFile.Split(New Char() {"\"c})(sFile.Split(New Char() {"\"c}).Length() - 1))
+                    ' Only the part after the last separator is stored.
+                    odtFic.SetValue("Fichiers", odtFic.Rows.Count - 1, sFile.Split(New Char() {"\"c, "/"c})(sFile.Split(New Char() {"\"c, "/"c}).Length() - 1))
                 End If
             Next sFile
 
