@@ -295,7 +295,7 @@ Partial Public Class frmParcourirFichier
             Dim sDirectories() As String = Nothing
 
             Try
-                sDirectories = System.IO.Directory.GetDirectories(sRootPath & "\" & pSubDirectory)
+                sDirectories = System.IO.Directory.GetDirectories((sRootPath & "\" & pSubDirectory).Replace("\"c, System.IO.Path.DirectorySeparatorChar))
             Catch exc As Exception
                 Exit Sub
             End Try
@@ -330,7 +330,7 @@ Partial Public Class frmParcourirFichier
         Dim sDirectories() As String = Nothing
 
         Try
-            sDirectories = System.IO.Directory.GetDirectories(sRootPath + IIf(pSubDirectory = "", "", "\" & pSubDirectory))
+            sDirectories = System.IO.Directory.GetDirectories((sRootPath + IIf(pSubDirectory = "", "", "\" & pSubDirectory)).Replace("\"c, System.IO.Path.DirectorySeparatorChar))
         Catch exc As Exception
             Exit Sub
         End Try
@@ -354,7 +354,7 @@ Partial Public Class frmParcourirFichier
             Dim sFiles() As String, sFileType As String
             Dim odtFic As SAPbouiCOM.DataTable
 
-            sFiles = System.IO.Directory.GetFiles(sRootPath & "\" & pSubDirectory)
+            sFiles = System.IO.Directory.GetFiles((sRootPath & "\" & pSubDirectory).Replace("\"c, System.IO.Path.DirectorySeparatorChar))
             odtFic = SBOforms.ActiveForm.DataSources.DataTables.Item("DT_1")
             odtFic.Rows.Clear()
 
