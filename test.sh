@@ -12,6 +12,7 @@ SELECT 'CREATE DATABASE crystalbox OWNER crystalbox' WHERE NOT EXISTS (SELECT 1 
 SQL
 PGPASSWORD=crystalbox psql -q -h localhost -U crystalbox -d crystalbox -f src/schema.sql
 dotnet build tests/B1CrystalBoxAddon.Tests.vbproj -nologo -v q
-MONO_IOMAP=all mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe tests/bin/Debug/net48/B1CrystalBoxAddon.Tests.dll -noshadow | tee /tmp/xunit.out || rc=$?
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+MONO_IOMAP=all mono "$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Debug/net48/B1CrystalBoxAddon.Tests.dll -noshadow | tee /tmp/xunit.out || rc=$?
 awk -F'[:,] *' '/Total:/ { print $2 - $4 - $6 - $8 " passed, " $4 + $6 " failed" }' /tmp/xunit.out
 exit "${rc:-0}"
