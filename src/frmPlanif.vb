@@ -117,6 +117,8 @@ Public Class frmPlanif
             ' Name is read from the current record, the first row returned, and written into the
             ' same row prow.
             CType(pForm.Items.Item("gSeq").Specific, SAPbouiCOM.Grid).DataTable.SetValue("Name", prow, rs.Fields.Item("Name").Value.ToString())
+            rs.Close()
+            cmd.ActiveConnection = Nothing
 
         Else
             CType(pForm.Items.Item("gSeq").Specific, SAPbouiCOM.Grid).DataTable.SetValue("Name", prow, "")

@@ -86,6 +86,11 @@ Namespace ADODB
         Public Sub MoveNext()
             Position += 1
         End Sub
+
+        ''' <summary>Releases the rows: the recordset is empty afterwards.</summary>
+        Public Sub Close()
+            Rows.Clear()
+        End Sub
     End Class
 
     Public Class Fields
