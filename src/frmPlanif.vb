@@ -912,7 +912,6 @@ Public Class frmPlanif
                 .Items.Item("rHTML").Width = lParamsRptWidth
 
                 .Items.Item("lRefresh").Left = .Items.Item("rbPDF").Left + 10
-                Dim tttt As Boolean = .Items.Item("lRefresh").Visible
                 .Items.Item("tRefresh").Left = .Items.Item("lRefresh").Left + .Items.Item("lRefresh").Width + 15
                 .Items.Item("lRefresh2").Left = .Items.Item("tRefresh").Left + .Items.Item("tRefresh").Width + 15
                 .Items.Item("lURL").Left = .Items.Item("rbPDF").Left + 10
