@@ -445,7 +445,7 @@ Public Class frmPlanif
                         ' A four-character value gets a colon inserted after two characters and is
                         ' written back, so 0930 becomes 09:30; this rewrite stays even if the
                         ' sequence check then returns 2. Other lengths, such as 930, return 1.
-                        CType(form.Items.Item("tHour2").Specific, SAPbouiCOM.EditText).Value = Hour.Insert(2, ":")
+                        txt.Value = Hour.Insert(2, ":")
                     Else
                         'Erreur saisie heure
                         Return 1
