@@ -191,7 +191,7 @@ Partial Public Class frmParcourirFichier
             Dim oDTDos As SAPbouiCOM.DataTable
             Dim oGrdDos As SAPbouiCOM.Grid
 
-            Dim i, RowCount, iNiv, iMaxNiv As Integer
+            Dim i, iNiv, iMaxNiv As Integer
 
             oDTDos = pForm.DataSources.DataTables.Item("DT_0")
             oDTDos.Clear()
