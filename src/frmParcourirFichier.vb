@@ -302,13 +302,13 @@ Partial Public Class frmParcourirFichier
 
             If sDirectories.Length() = 0 Then
                 ' Writes through the active form, not a passed form.
-                Dim ogrdDos As SAPbouiCOM.DataTable = SBOforms.ActiveForm.DataSources.DataTables.Item("DT_0")
+                Dim oDTDos As SAPbouiCOM.DataTable = SBOforms.ActiveForm.DataSources.DataTables.Item("DT_0")
                 Dim sArrayDir As String() = pSubDirectory.Split("\")
-                ogrdDos.Rows.Add()
+                oDTDos.Rows.Add()
                 Dim i As Integer = 1
                 For Each sLibelle As String In sArrayDir
                     If sLibelle <> "" Then
-                        ogrdDos.SetValue("Col" + i.ToString, ogrdDos.Rows.Count - 1, sLibelle)
+                        oDTDos.SetValue("Col" + i.ToString, oDTDos.Rows.Count - 1, sLibelle)
                         i = i + 1
                     End If
                 Next sLibelle
