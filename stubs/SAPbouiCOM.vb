@@ -111,16 +111,16 @@ Namespace SAPbouiCOM
 
         ''' <summary>Carries out one user action, as read from standard input.</summary>
         Public Sub Act(ByVal Line As String)
-            Dim w As String() = Line.Trim().Split(New Char() {" "c}, 4)
+            Dim sWords As String() = Line.Trim().Split(New Char() {" "c}, 4)
             Try
-                Select Case w(0)
+                Select Case sWords(0)
                     Case "quit"
                         RaiseEvent AppEvent(BoAppEventTypes.aet_ShutDown)
                     Case "menu"
-                        Menus.Item(w(1))
+                        Menus.Item(sWords(1))
                         Dim bBubble As Boolean = True
                         For Each bBefore As Boolean In {True, False}
-                            Dim pVal As New MenuEvent With {.MenuUID = w(1), .BeforeAction = bBefore}
+                            Dim pVal As New MenuEvent With {.MenuUID = sWords(1), .BeforeAction = bBefore}
                             Try
                                 RaiseEvent MenuEvent(pVal, bBubble)
                             Catch ex As Exception
@@ -129,37 +129,37 @@ Namespace SAPbouiCOM
                             If Not bBubble Then Exit For
                         Next
                     Case Else
-                        Dim oForm As Form = Forms.Item(w(1))
+                        Dim oForm As Form = Forms.Item(sWords(1))
                         Forms.Activate(oForm)
-                        Dim oSpecific As Object = If(w.Length > 2 AndAlso w(0) <> "resize", oForm.Items.Item(w(2)).Specific, Nothing)
-                        Select Case w(0)
+                        Dim oSpecific As Object = If(sWords.Length > 2 AndAlso sWords(0) <> "resize", oForm.Items.Item(sWords(2)).Specific, Nothing)
+                        Select Case sWords(0)
                             Case "press"
-                                RaiseItemEvent(oForm, BoEventTypes.et_ITEM_PRESSED, w(2))
+                                RaiseItemEvent(oForm, BoEventTypes.et_ITEM_PRESSED, sWords(2))
                             Case "click"
-                                Dim iRow As Integer = If(w.Length > 3, CInt(w(3)), -1)
-                                RaiseItemEvent(oForm, BoEventTypes.et_CLICK, w(2), iRow, "", Sub() If TypeOf oSpecific Is Grid AndAlso iRow >= 0 Then oSpecific.Rows.SelectedRows.Add(iRow, oSpecific.SelectionMode = BoMatrixSelect.ms_Auto))
+                                Dim iRow As Integer = If(sWords.Length > 3, CInt(sWords(3)), -1)
+                                RaiseItemEvent(oForm, BoEventTypes.et_CLICK, sWords(2), iRow, "", Sub() If TypeOf oSpecific Is Grid AndAlso iRow >= 0 Then oSpecific.Rows.SelectedRows.Add(iRow, oSpecific.SelectionMode = BoMatrixSelect.ms_Auto))
                             Case "dblclick"
-                                Dim sRowCol As String() = w(3).Split(" "c)
-                                RaiseItemEvent(oForm, BoEventTypes.et_DOUBLE_CLICK, w(2), CInt(sRowCol(0)), sRowCol(1))
+                                Dim sRowCol As String() = sWords(3).Split(" "c)
+                                RaiseItemEvent(oForm, BoEventTypes.et_DOUBLE_CLICK, sWords(2), CInt(sRowCol(0)), sRowCol(1))
                             Case "expand"
                                 Dim oGrid As Grid = oSpecific
-                                Dim iRow As Integer = CInt(w(3))
-                                RaiseItemEvent(oForm, BoEventTypes.et_MATRIX_COLLAPSE_PRESSED, w(2), iRow, oGrid.DataTable.Names(oGrid.Layout()(iRow)(0) - 1), Sub() oGrid.Rows.Toggle(iRow))
+                                Dim iRow As Integer = CInt(sWords(3))
+                                RaiseItemEvent(oForm, BoEventTypes.et_MATRIX_COLLAPSE_PRESSED, sWords(2), iRow, oGrid.DataTable.Names(oGrid.Layout()(iRow)(0) - 1), Sub() oGrid.Rows.Toggle(iRow))
                             Case "select"
-                                RaiseItemEvent(oForm, BoEventTypes.et_COMBO_SELECT, w(2), -1, "", Sub() oSpecific.Select(w(3), BoSearchKey.psk_ByValue))
+                                RaiseItemEvent(oForm, BoEventTypes.et_COMBO_SELECT, sWords(2), -1, "", Sub() oSpecific.Select(sWords(3), BoSearchKey.psk_ByValue))
                             Case "type"
-                                oSpecific.Value = If(w.Length > 3, w(3), "")
-                                RaiseItemEvent(oForm, BoEventTypes.et_VALIDATE, w(2))
+                                oSpecific.Value = If(sWords.Length > 3, sWords(3), "")
+                                RaiseItemEvent(oForm, BoEventTypes.et_VALIDATE, sWords(2))
                             Case "resize"
-                                oForm.ClientWidth = CInt(w(2))
-                                oForm.ClientHeight = CInt(w(3))
+                                oForm.ClientWidth = CInt(sWords(2))
+                                oForm.ClientHeight = CInt(sWords(3))
                                 RaiseItemEvent(oForm, BoEventTypes.et_FORM_RESIZE, "")
                             Case "close"
                                 oForm.Close()
                             Case "show"
                                 oForm.Show()
                             Case Else
-                                Throw New ArgumentException("unknown action " & w(0))
+                                Throw New ArgumentException("unknown action " & sWords(0))
                         End Select
                 End Select
             Catch ex As Exception
